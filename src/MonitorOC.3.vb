@@ -358,6 +358,8 @@ Partial Public Class MonitorOC
     Public Function GetConnectionString(Optional strDatabase As String = Nothing) As String
         Dim _Svr, strConn As String
         _Svr = MCBxDataServer.SelectedItem.Value.ToString
+        ' The setting MONITOROC_DATASERVER, when set, replaces the box's server.
+        If Not String.IsNullOrEmpty(Environment.GetEnvironmentVariable("MONITOROC_DATASERVER")) Then _Svr = Environment.GetEnvironmentVariable("MONITOROC_DATASERVER")
         If IsNothing(strDatabase) Then strDatabase = "DATAMART"
         strConn = "Server=" & _Svr & ";Database=" & strDatabase & ";User Id=datamart;Password=<password>;Application Name=MonitorOC;Pooling=False;"
         Return strConn

@@ -1,0 +1,45 @@
+Imports Npgsql
+
+' Test helpers: the window as the program makes it, pointed at the stand-ins on this machine, and
+' the PostgreSQL database behind the SQL Server stand-in, reached with parameters.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+Public Module Stands
+
+    Public Const PgConn As String = "Host=127.0.0.1;Port=5433;Username=postgres;Database=monitoroc"
+
+    Public Function NewWindow(Optional server202 As Boolean = False) As Global.MonitorOC.MonitorOC
+        Environment.SetEnvironmentVariable("MONITOROC_DATASERVER", "127.0.0.1")
+        Environment.SetEnvironmentVariable("MONITOROC_SMTPHOST", "127.0.0.1")
+        Environment.SetEnvironmentVariable("MONITOROC_FTPHOST", "127.0.0.1:2121")
+        Dim frm As New Global.MonitorOC.MonitorOC()
+        frm.Show()
+        Application.DoEvents()
+        frm.MCBxDataServer.SelectedIndex = If(server202, 1, 0)
+        Return frm
+    End Function
+
+    ' Runs one statement with @p0, @p1... bound to the values.
+    Public Function Pg(sql As String, ParamArray values As Object()) As DataTable
+        Using cn As New NpgsqlConnection(PgConn)
+            cn.Open()
+            Using cmd As New NpgsqlCommand(sql, cn)
+                For i As Integer = 0 To values.Length - 1
+                    cmd.Parameters.AddWithValue("p" & i, If(values(i), DBNull.Value))
+                Next
+                Dim dt As New DataTable()
+                Using rd = cmd.ExecuteReader()
+                    dt.Load(rd)
+                End Using
+                Return dt
+            End Using
+        End Using
+    End Function
+
+    Public Sub Clear(ParamArray tables As String())
+        For Each t In tables
+            Pg("delete from " & t)
+        Next
+    End Sub
+
+End Module
