@@ -134,6 +134,8 @@ Partial Public Class MonitorOC
 
             Mailsmtp.Credentials = New System.Net.NetworkCredential("datamart@company.example", "<SMTP_PASSWORD>")
             Mailsmtp.Host = "smtp.office365.com"
+            ' The setting MONITOROC_SMTPHOST, when set, replaces the mail server.
+            If Not String.IsNullOrEmpty(Environment.GetEnvironmentVariable("MONITOROC_SMTPHOST")) Then Mailsmtp.Host = Environment.GetEnvironmentVariable("MONITOROC_SMTPHOST")
             Mailsmtp.Port = 587
             Mailsmtp.DeliveryMethod = SmtpDeliveryMethod.Network
             Mailsmtp.EnableSsl = True

@@ -28,3 +28,36 @@ if ! (exec 3<>/dev/tcp/127.0.0.1/1433) 2>/dev/null; then
     nohup dotnet SqlServer/bin/Debug/net10.0/SqlServer.dll 1433 >/tmp/monitoroc-sqlserver.log 2>&1 &
     for i in $(seq 50); do (exec 3<>/dev/tcp/127.0.0.1/1433) 2>/dev/null && break; sleep 0.2; done
 fi
+
+# The SMTP stand-in on 127.0.0.1:587, its certificate (for the name localhost, which Mono's TLS
+# checks) made once and trusted by Mono; mail lands in /tmp/monitoroc-mail.
+if ! (exec 3<>/dev/tcp/127.0.0.1/587) 2>/dev/null; then
+    CERTS=/tmp/monitoroc-certs
+    if [ ! -f $CERTS/smtp.crt ]; then
+        mkdir -p $CERTS
+        openssl req -x509 -newkey rsa:2048 -sha256 -days 3650 -nodes -subj "/CN=localhost" \
+            -addext "subjectAltName=DNS:localhost" -addext "basicConstraints=critical,CA:TRUE" \
+            -keyout $CERTS/smtp.key -out $CERTS/smtp.crt 2>/dev/null
+        cert-sync $CERTS/smtp.crt >/dev/null
+    fi
+    nohup /usr/bin/python3 Smtp/smtp_server.py $CERTS/smtp.crt $CERTS/smtp.key /tmp/monitoroc-mail 587 >/tmp/monitoroc-smtp.log 2>&1 &
+    for i in $(seq 50); do (exec 3<>/dev/tcp/127.0.0.1/587) 2>/dev/null && break; sleep 0.2; done
+fi
+
+# The FTP stand-in on 127.0.0.1:2121 with the program's two accounts; their folders are
+# /tmp/monitoroc-ftp/<account>, with the folders the program's addresses name.
+if ! (exec 3<>/dev/tcp/127.0.0.1/2121) 2>/dev/null; then
+    FTPROOT=/tmp/monitoroc-ftp
+    mkdir -p "$FTPROOT/ftpuser@supplier.example/resguardos" "$FTPROOT/ftpuser@ftp.example/FacProvPagadas" \
+             "$FTPROOT/ftpuser@ftp.example/resguardos/Resguardos"
+    nohup /usr/bin/python3 Ftp/ftp_server.py $FTPROOT 2121 'ftpuser@supplier.example:<FTP_PASSWORD>' \
+        'ftpuser@ftp.example:<FTP_PASSWORD>' >/tmp/monitoroc-ftp.log 2>&1 &
+    for i in $(seq 50); do (exec 3<>/dev/tcp/127.0.0.1/2121) 2>/dev/null && break; sleep 0.2; done
+fi
+
+# The shared folders the code names, as local folders (MONO_IOMAP=all maps \\host\share\x to
+# /host/share/x).
+mkdir -p "/192.168.1.104/EdcConnect/JALVAVIA/REMADV/INF" "/192.168.1.104/F/Beldavan 2020/InfResguardos" \
+         "/192.168.1.104/F/Beldavan 2020/FacturasProv_Pagadas" "/192.168.1.104/F/Beldavan 2020/Compras/Reportes ANA/Procesado" \
+         "/192.168.1.194/Programs/CUSTOM/CrearCxP/Dalrirel 2019/Relacion FAC Resg/resguardos" \
+         "$(cd .. && pwd)/src/bin/Debug/net48/InfResguardos"

@@ -10,7 +10,7 @@ Public Module Stands
 
     Public Function NewWindow(Optional server202 As Boolean = False) As Global.MonitorOC.MonitorOC
         Environment.SetEnvironmentVariable("MONITOROC_DATASERVER", "127.0.0.1")
-        Environment.SetEnvironmentVariable("MONITOROC_SMTPHOST", "127.0.0.1")
+        Environment.SetEnvironmentVariable("MONITOROC_SMTPHOST", "localhost")
         Environment.SetEnvironmentVariable("MONITOROC_FTPHOST", "127.0.0.1:2121")
         Dim frm As New Global.MonitorOC.MonitorOC()
         frm.Show()
@@ -41,5 +41,41 @@ Public Module Stands
             Pg("delete from " & t)
         Next
     End Sub
+
+End Module
+
+Public Module Waits
+
+    Public Const MailFolder As String = "/tmp/monitoroc-mail"
+
+    ' Pumps the window's messages until the condition holds (the mail is sent asynchronously).
+    Public Function WaitFor(cond As Func(Of Boolean), Optional seconds As Integer = 20) As Boolean
+        Dim until As Date = Now.AddSeconds(seconds)
+        Do
+            If cond() Then Return True
+            Application.DoEvents()
+            Threading.Thread.Sleep(50)
+        Loop While Now < until
+        Return cond()
+    End Function
+
+    Public Sub ClearMail()
+        IO.Directory.CreateDirectory(MailFolder)
+        For Each f In IO.Directory.GetFiles(MailFolder)
+            IO.File.Delete(f)
+        Next
+    End Sub
+
+    ' The mails kept by the SMTP stand-in, oldest first.
+    Public Function Mails(Optional count As Integer = 1) As String()
+        WaitFor(Function() IO.Directory.GetFiles(MailFolder, "*.eml").Length >= count)
+        Threading.Thread.Sleep(1200)
+        Return IO.Directory.GetFiles(MailFolder, "*.eml").OrderBy(Function(f) f).Select(Function(f) IO.File.ReadAllText(f)).ToArray()
+    End Function
+
+    Public Function Header(mail As String, name As String) As String
+        Dim m = Text.RegularExpressions.Regex.Match(mail, "^" & name & ": (.*(?:\r\n[ \t].*)*)", Text.RegularExpressions.RegexOptions.Multiline)
+        Return If(m.Success, Text.RegularExpressions.Regex.Replace(m.Groups(1).Value, "\r\n[ \t]+", " "), Nothing)
+    End Function
 
 End Module
