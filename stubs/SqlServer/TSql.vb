@@ -82,10 +82,15 @@ Public Module TSql
         Loop
     End Function
 
-    ' The names as the statement spells them, so result columns keep their case (CLAVE, fechaReg).
+    ' The names as the statement spells them, aliases first, so result columns keep their case
+    ' (CLAVE, fechaReg).
     Public Function Identifiers(sql As String) As Dictionary(Of String, String)
         Dim names As New Dictionary(Of String, String)
-        For Each m As Match In Regex.Matches(Regex.Replace(sql, "'(?:[^']|'')*'", ""), "[A-Za-z_]\w*")
+        Dim code As String = Regex.Replace(sql, "'(?:[^']|'')*'", "")
+        For Each m As Match In Regex.Matches(code, "\bas\s+([A-Za-z_]\w*)|([A-Za-z_]\w*)", RegexOptions.IgnoreCase)
+            If m.Groups(1).Success Then names(m.Groups(1).Value.ToLowerInvariant()) = m.Groups(1).Value
+        Next
+        For Each m As Match In Regex.Matches(code, "[A-Za-z_]\w*")
             If Not names.ContainsKey(m.Value.ToLowerInvariant()) Then names.Add(m.Value.ToLowerInvariant(), m.Value)
         Next
         Return names

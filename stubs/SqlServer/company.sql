@@ -10,7 +10,7 @@ create table prov_fact_resg (prov_rfc varchar(20), prov_folio varchar(40), prov_
                              fecha_archivo varchar(8));
 -- The custody report: every supplier invoice held against a receipt.
 create function sp_cons_inf_resg() returns table (rfc varchar, folio varchar, resguardo numeric, estado char, fecha varchar)
-    language sql as 'select prov_rfc, prov_folio, prov_resg, prov_estado, fecha_archivo from prov_fact_resg order by fecha_archivo, prov_rfc, prov_folio';
+    language sql set search_path from current as 'select prov_rfc, prov_folio, prov_resg, prov_estado, fecha_archivo from prov_fact_resg order by fecha_archivo, prov_rfc, prov_folio';
 
 create table apobl (idvend varchar(12), idinvc varchar(22), dateinvc numeric(9,0), datepaid numeric(9,0), cntbtch int,
                     cntitem int, amtinvctc numeric(19,2), idtrxtype int, swpaid int, amtduetc numeric(19,2),
@@ -42,13 +42,13 @@ create table txt_heb (like txt_chedraui including all);
 create table txt_liverpool (like txt_chedraui including all);
 create table txt_soriana (like txt_chedraui including all);
 create table txt_palacioh (like txt_chedraui including all);
-create function txt_chedraui1() returns void language sql as $$select public.txt_load('txt_orden_comp_ched', 'txt_chedraui', '&', 0)$$;
-create function txt_walmart1() returns void language sql as $$select public.txt_load('txt_orden_comp_wm', 'txt_walmart', '&', 0)$$;
-create function txt_cityfresco1() returns void language sql as $$select public.txt_load('txt_orden_comp_cf', 'txt_cityfresco', '&', 0)$$;
-create function txt_ins_heb() returns void language sql as $$select public.txt_load('txt_orden_comp_heb', 'txt_heb', '&', 0)$$;
-create function txt_liverpool1() returns void language sql as $$select public.txt_load('txt_orden_comp_liv', 'txt_liverpool', '&', 5)$$;
-create function txt_soriana1() returns void language sql as $$select public.txt_load('txt_orden_comp_sor', 'txt_soriana', '&', 0)$$;
-create function txt_phierro1() returns void language sql as $$select public.txt_load('txt_orden_comp_ph', 'txt_palacioh', ',', 0)$$;
+create function txt_chedraui1() returns void language sql set search_path from current as $$select public.txt_load('txt_orden_comp_ched', 'txt_chedraui', '&', 0)$$;
+create function txt_walmart1() returns void language sql set search_path from current as $$select public.txt_load('txt_orden_comp_wm', 'txt_walmart', '&', 0)$$;
+create function txt_cityfresco1() returns void language sql set search_path from current as $$select public.txt_load('txt_orden_comp_cf', 'txt_cityfresco', '&', 0)$$;
+create function txt_ins_heb() returns void language sql set search_path from current as $$select public.txt_load('txt_orden_comp_heb', 'txt_heb', '&', 0)$$;
+create function txt_liverpool1() returns void language sql set search_path from current as $$select public.txt_load('txt_orden_comp_liv', 'txt_liverpool', '&', 5)$$;
+create function txt_soriana1() returns void language sql set search_path from current as $$select public.txt_load('txt_orden_comp_sor', 'txt_soriana', '&', 0)$$;
+create function txt_phierro1() returns void language sql set search_path from current as $$select public.txt_load('txt_orden_comp_ph', 'txt_palacioh', ',', 0)$$;
 
 create view vw_octiendastxt as
 select o.origen, o.num_ped as num_oc, o.upc, o.cant_oc, o.empaque, o.precio, o.fecha_oc, o.fecha_canc, o.fecha_reg, o.estatus

@@ -67,10 +67,14 @@ Public Module Waits
     End Sub
 
     ' The mails kept by the SMTP stand-in, oldest first.
-    Public Function Mails(Optional count As Integer = 1) As String()
-        WaitFor(Function() IO.Directory.GetFiles(MailFolder, "*.eml").Length >= count)
-        Threading.Thread.Sleep(1200)
+    Public Function Mails() As String()
         Return IO.Directory.GetFiles(MailFolder, "*.eml").OrderBy(Function(f) f).Select(Function(f) IO.File.ReadAllText(f)).ToArray()
+    End Function
+
+    ' The first mail that holds the text, once the stand-in has it (Nothing after 20 s).
+    Public Function MailWith(text As String) As String
+        WaitFor(Function() Mails().Any(Function(m) m.Contains(text)))
+        Return Mails().FirstOrDefault(Function(m) m.Contains(text))
     End Function
 
     Public Function Header(mail As String, name As String) As String
