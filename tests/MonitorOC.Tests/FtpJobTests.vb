@@ -48,13 +48,12 @@ Public Class FtpJobTests
         PaidInvoice("landador", "V2", 20200102, 200)
         Pg("insert into datamart.configuracion (tipo, nombre, descrip, valor, req, ref_id) values ('EML', 'MONITOR_FACTPROV_PAG', 'Ana', @p0, 1, 1)", "ana@company.example")
         Using frm = NewWindow(server202:=True)
-            frm.MTxtPathFPag.Text = "/192.168.1.104/F/Beldavan 2020/FacturasProv_Pagadas"
             frm.MBtnFactProvPag.PerformClick()
             Dim sName As String = "FacturasProvPag_" & iToday & ".csv"
             Dim lines = File.ReadAllLines(FtpCompany & "/FacProvPagadas/" & sName)
             Assert.Equal({"IDVEND,NAMEVEND,TAXCODE,IDINVC,DATEINVC,DATEPAID,CNTBTCH,CNTITEM,AMTINVCTC,UUID",
                           "V1,Proveedor V1,RFCV1,FAC-V1,20261101," & iToday & ",7,100,100.00,UUID-V1"}, lines)
-            Assert.Equal(lines, File.ReadAllLines(frm.MTxtPathFPag.Text & "/" & sName))
+            Assert.Equal(lines, File.ReadAllLines("/192.168.1.104/F/Beldavan 2020/FacturasProv_Pagadas/" & sName))
             Assert.NotNull(MailWith("Subject: =?utf-8?Q?Env=C3=ADo=20FacturasProv=5FPagadas"))
             Assert.Equal("Ult. Ejec. = " & Format(Now, "HH:mm"), frm.MLblLast.Text)
 
