@@ -402,7 +402,8 @@ Partial Public Class MonitorOC
     Public Sub Reportes_ANA(ByVal strTime As String)
         Dim excel As New ExcelUtils
         Dim strSheetName As String
-        Dim sPath As String = MTxtRepANA.Text
+        ' After a pick the box holds the chosen file, whose folder is loaded.
+        Dim sPath As String = If(File.Exists(MTxtRepANA.Text), Path.GetDirectoryName(MTxtRepANA.Text), MTxtRepANA.Text)
         Dim sFile As String
         Dim sSQL As String
         Dim sPedimento As String

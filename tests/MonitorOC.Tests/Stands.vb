@@ -83,3 +83,26 @@ Public Module Waits
     End Function
 
 End Module
+
+Public Module Dialogs
+
+    ' Runs the action, closing each message box it opens; returns them as "caption: text".
+    Public Function Closing(action As Action) As List(Of String)
+        Dim shown As New List(Of String)
+        Dim tmr As New Timer With {.Interval = 100}
+        AddHandler tmr.Tick, Sub()
+                                 For Each f In Application.OpenForms.Cast(Of Form).Where(Function(x) x.GetType().Name = "MessageBoxForm").ToList()
+                                     shown.Add(f.Text & ": " & f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f))
+                                     f.Close()
+                                 Next
+                             End Sub
+        tmr.Start()
+        Try
+            action()
+        Finally
+            tmr.Dispose()
+        End Try
+        Return shown
+    End Function
+
+End Module
