@@ -79,7 +79,7 @@ Public Module Waits
 
     Public Function Header(mail As String, name As String) As String
         Dim m = Text.RegularExpressions.Regex.Match(mail, "^" & name & ": (.*(?:\r\n[ \t].*)*)", Text.RegularExpressions.RegexOptions.Multiline)
-        Return If(m.Success, Text.RegularExpressions.Regex.Replace(m.Groups(1).Value, "\r\n[ \t]+", " "), Nothing)
+        Return If(m.Success, Text.RegularExpressions.Regex.Replace(m.Groups(1).Value, "\r\n[ \t]+", " ").TrimEnd(ChrW(13)), Nothing)
     End Function
 
 End Module
