@@ -39,18 +39,18 @@ create function dbo.fnrazonsoc(s text) returns text language sql immutable
 create function dbo.fnfmtamnt(n numeric, symbol text) returns text language sql immutable
     as $$select symbol || to_char(n, 'FM999,999,999,990.00')$$;
 
--- Staged INF lines of one chain into its orders table: a line of four fields is an order
--- header (order number, order date yyMMdd or yyyyMMdd, campaign start, due date); a longer line
--- after it is a detail (order number, UPC, boxes, pieces per pack, price). Liverpool's order
--- date comes after five more characters.
+-- Staged INF lines of one chain into its orders table, in the order they came. An order header
+-- is the order number, the order date, the campaign start and the due date (dates yyMMdd or
+-- yyyyMMdd; Liverpool's order date comes after five more characters); the detail lines after it
+-- carry the order number, UPC, boxes ordered, pieces per pack and price.
 create function public.txt_load(staging text, orders text, delim text, skip int) returns void language plpgsql as $$
 declare
     r record; f text[]; num text; d_oc date; d_canc date;
 begin
     for r in execute format('select linea from %I where estatus = ''0'' order by id', staging) loop
-        f := string_to_array(r.linea, delim);
-        if array_length(f, 1) = 4 then
-            num := f[1];
+        f := string_to_array(trim(r.linea), delim);
+        if array_length(f, 1) >= 4 and trim(f[3]) ~ '^(\d{6}|\d{8})$' and trim(f[4]) ~ '^(\d{6}|\d{8})$' then
+            num := trim(f[1]);
             d_oc := public.txt_date(substr(f[2], skip + 1));
             d_canc := public.txt_date(f[4]);
         elsif array_length(f, 1) >= 5 and num is not null then
