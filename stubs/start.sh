@@ -1,5 +1,6 @@
 #!/bin/bash
-# Starts what MonitorOC needs on this machine: the X display under Xvfb and the stand-ins in stubs/.
+# Starts what MonitorOC needs on this machine: the X display under Xvfb with a window manager, and
+# the stand-ins in stubs/.
 # Each is started once; running the script again leaves running ones alone.
 cd "$(dirname "$0")"
 export DISPLAY=${DISPLAY:-:99}
@@ -7,6 +8,8 @@ if ! xdpyinfo -display "$DISPLAY" >/dev/null 2>&1; then
     Xvfb "$DISPLAY" -screen 0 1280x1024x24 >/dev/null 2>&1 &
     for i in $(seq 50); do xdpyinfo -display "$DISPLAY" >/dev/null 2>&1 && break; sleep 0.2; done
 fi
+# A window manager, so that windows get their frame and can be minimised.
+pgrep -x openbox >/dev/null || (openbox >/dev/null 2>&1 &)
 
 # PostgreSQL behind the SQL Server stand-in: a cluster of its own on 127.0.0.1:5433, loaded anew
 # with stubs/SqlServer/schema.sql each time it starts.

@@ -26,7 +26,7 @@ Public Class AnaTests
         MiniExcel.SaveAs(sFile, New Dictionary(Of String, Object) From {{"Encabezado", hdr}, {"Detalle", det}}, overwriteFile:=True)
     End Sub
 
-    Private Shared Function NewFolder() As String
+    Public Shared Function NewFolder() As String
         Dim sDir As String = Path.Combine(Path.GetTempPath(), "ana-" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(Path.Combine(sDir, "Procesado"))
         Clear("datamart.pedimentos_hdr", "datamart.pedimentos_det", "datamart.pedimentos_marb", "datamart.configuracion")
@@ -73,19 +73,6 @@ Public Class AnaTests
             Assert.Equal({"Reportes ANA:: Valor numérico no válido: N/A"}, shown)
             Assert.Equal(0, Pg("select * from datamart.pedimentos_hdr").Rows.Count)
             Assert.True(File.Exists(Path.Combine(sDir, "mal.xlsx")))
-        End Using
-    End Sub
-
-    <Fact>
-    Public Sub ArchivosAnaWithNoFilesSendsTheNoticeWithNone()
-        Dim sDir As String = NewFolder()
-        ClearMail()
-        Using frm = NewWindow(server202:=True)
-            frm.MTxtRepANA.Text = sDir
-            frm.MBtnANA.PerformClick()
-            Dim mail = MailWith("Subject: Procesamiento de Archivos de Pedimentos ANA")
-            Assert.Contains("<th>pedimento</th>", mail)
-            Assert.DoesNotContain("<td>", mail)
         End Using
     End Sub
 

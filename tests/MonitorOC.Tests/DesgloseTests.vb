@@ -13,7 +13,8 @@ Public Class DesgloseTests
         Clear("landador.wm_aviso_pago", "datamart.configuracion")
         Pg("insert into landador.wm_aviso_pago (num_comprob, importe, fechareg) values ('CH-OLD', 1, '2026-01-01 10:00')")
         Pg("insert into datamart.configuracion (tipo, nombre, descrip, valor, req, ref_id) values ('EML', 'MONITOR_DESGLOSE', 'Ana', @p0, 1, 1)", "ana@company.example")
-        For Each f In Directory.GetFiles(Inbox) : File.Delete(f) : Next
+        If Directory.Exists(Inbox) Then Directory.Delete(Inbox, True)
+        Directory.CreateDirectory(Inbox)
         File.WriteAllLines(Inbox & "uno.INF", {Advice("CH-100", "D1", "1500.25"), "", "corta&1", Advice("CH-100", "D2", "99.75"), Advice("CH-OLD", "D9", "5")})
         File.WriteAllLines(Inbox & "dos.INF", {Advice("CH-200", "D3", "10")})
         ClearMail()

@@ -58,7 +58,10 @@ Public Class VentasTests
                           Ymd(Start) & "|(TOTAL) ====== $150.00 ======|====== (1)|100.00|50.00|", Ymd(Start) & "|(C1) Cliente C1, CDMX|101 {3}|100.00|50.00|Abierta"},
                          Rows(frm, "fecha_ov", "cliente", "num_ov", "aba", "vin", "factura"))
             Dim mail = MailWith("Seguimiento de Ventas (" & Ymd(Today) & ") - Agente Uno")
+            ' The agent in To, the copies in Bcc.
             Assert.Equal("uno@company.example, jefe@company.example", Header(mail, "X-Rcpt-To"))
+            Assert.Equal("""Agente Uno"" <uno@company.example>", Header(mail, "To"))
+            Assert.Null(Header(mail, "Cc"))
             Assert.Contains("<td>102 {3}</td>", mail)
             Assert.Equal("Ult. Ejec. = " & Format(Now, "HH:mm"), frm.MLblLast.Text)
         End Using
