@@ -198,6 +198,11 @@ Namespace MetroFramework.Controls
         Public Property UseSelectable As Boolean
         Public Property UseCustomBackColor As Boolean
         Public Property FontWeight As MetroComboBoxWeight
+
+        ' A list to pick from, not a box to type in.
+        Public Sub New()
+            DropDownStyle = ComboBoxStyle.DropDownList
+        End Sub
     End Class
 
     Public Class MetroProgressBar
