@@ -14,7 +14,7 @@ Public Class CargaOcTests
     End Function
 
     Private Shared Sub ClearOrders()
-        Clear("datamart.configuracion", "datamart.orders_txt", "datamart.articulos", "landador.iciloc", "landador.txt_walmart", "landador.txt_cityfresco",
+        Clear("datamart.configuracion", "datamart.orders_txt", "datamart.orders_hdr", "datamart.articulos", "landador.iciloc", "landador.txt_walmart", "landador.txt_cityfresco",
               "landador.txt_heb", "landador.txt_liverpool", "landador.txt_palacioh", "landador.txt_orden_comp_wm")
     End Sub
 

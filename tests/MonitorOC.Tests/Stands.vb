@@ -59,7 +59,9 @@ Public Module Waits
         Return cond()
     End Function
 
+    ' Lets the mails still on their way land, then empties the folder.
     Public Sub ClearMail()
+        WaitFor(Function() False, 2)
         IO.Directory.CreateDirectory(MailFolder)
         For Each f In IO.Directory.GetFiles(MailFolder)
             IO.File.Delete(f)
