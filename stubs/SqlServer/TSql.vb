@@ -1,5 +1,5 @@
-' The plain rewrite of the T-SQL forms MonitorOC's statements use into PostgreSQL. String literals
-' are set aside first, so nothing inside them is touched.
+' Part of the SQL Server stand-in: the plain rewrite of the T-SQL forms MonitorOC's statements use
+' into PostgreSQL. String literals are set aside first, so nothing inside them is touched.
 Imports System.Text
 Imports System.Text.RegularExpressions
 

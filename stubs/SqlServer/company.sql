@@ -1,4 +1,4 @@
--- One company's database (LANDADOR or PRUMAR), loaded by schema.sql once for each.
+-- SQL Server stand-in: one company's database (LANDADOR or PRUMAR), loaded by schema.sql once for each.
 create schema :"db";
 set search_path = :"db";
 
