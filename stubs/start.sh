@@ -3,6 +3,8 @@
 # the stand-ins in stubs/.
 # Each is started once; running the script again leaves running ones alone.
 cd "$(dirname "$0")"
+listening() { (exec 3<>/dev/tcp/127.0.0.1/$1) 2>/dev/null; }
+await_port() { for i in $(seq 50); do listening $1 && break; sleep 0.2; done; }
 export DISPLAY=${DISPLAY:-:99}
 if ! xdpyinfo -display "$DISPLAY" >/dev/null 2>&1; then
     Xvfb "$DISPLAY" -screen 0 1280x1024x24 >/dev/null 2>&1 &
@@ -26,15 +28,15 @@ if ! "$PGBIN/pg_isready" -q -h 127.0.0.1 -p 5433; then
 fi
 
 # The SQL Server stand-in on 127.0.0.1:1433.
-if ! (exec 3<>/dev/tcp/127.0.0.1/1433) 2>/dev/null; then
+if ! listening 1433; then
     dotnet build -v q -nologo SqlServer/SqlServer.vbproj >/dev/null || exit 1
     nohup dotnet SqlServer/bin/Debug/net10.0/SqlServer.dll 1433 >/tmp/monitoroc-sqlserver.log 2>&1 &
-    for i in $(seq 50); do (exec 3<>/dev/tcp/127.0.0.1/1433) 2>/dev/null && break; sleep 0.2; done
+    await_port 1433
 fi
 
 # The SMTP stand-in on 127.0.0.1:587, its certificate (for the name localhost, which Mono's TLS
 # checks) made once and trusted by Mono; mail lands in /tmp/monitoroc-mail.
-if ! (exec 3<>/dev/tcp/127.0.0.1/587) 2>/dev/null; then
+if ! listening 587; then
     CERTS=/tmp/monitoroc-certs
     if [ ! -f $CERTS/smtp.crt ]; then
         mkdir -p $CERTS
@@ -44,18 +46,18 @@ if ! (exec 3<>/dev/tcp/127.0.0.1/587) 2>/dev/null; then
         cert-sync $CERTS/smtp.crt >/dev/null
     fi
     nohup /usr/bin/python3 Smtp/smtp_server.py $CERTS/smtp.crt $CERTS/smtp.key /tmp/monitoroc-mail 587 >/tmp/monitoroc-smtp.log 2>&1 &
-    for i in $(seq 50); do (exec 3<>/dev/tcp/127.0.0.1/587) 2>/dev/null && break; sleep 0.2; done
+    await_port 587
 fi
 
 # The FTP stand-in on 127.0.0.1:2121 with the program's two accounts; their folders are
 # /tmp/monitoroc-ftp/<account>, with the folders the program's addresses name.
-if ! (exec 3<>/dev/tcp/127.0.0.1/2121) 2>/dev/null; then
+if ! listening 2121; then
     FTPROOT=/tmp/monitoroc-ftp
     mkdir -p "$FTPROOT/ftpuser@supplier.example/resguardos" "$FTPROOT/ftpuser@ftp.example/FacProvPagadas" \
              "$FTPROOT/ftpuser@ftp.example/resguardos/Resguardos"
     nohup /usr/bin/python3 Ftp/ftp_server.py $FTPROOT 2121 'ftpuser@supplier.example:<FTP_PASSWORD>' \
         'ftpuser@ftp.example:<FTP_PASSWORD>' >/tmp/monitoroc-ftp.log 2>&1 &
-    for i in $(seq 50); do (exec 3<>/dev/tcp/127.0.0.1/2121) 2>/dev/null && break; sleep 0.2; done
+    await_port 2121
 fi
 
 # The shared folders the code names, as local folders (MONO_IOMAP=all maps \\host\share\x to

@@ -194,12 +194,10 @@ Public Class TdsConnection
                     End If
                 End Using
             End Using
-        Catch ex As PostgresException
-            w = New TokenWriter()
-            w.ErrorToken(ex.MessageText).Done(&H2, 0, 0)
         Catch ex As Exception
+            ' PostgreSQL's own text, without its SQLSTATE prefix.
             w = New TokenWriter()
-            w.ErrorToken(ex.Message).Done(&H2, 0, 0)
+            w.ErrorToken(If(TryCast(ex, PostgresException)?.MessageText, ex.Message)).Done(&H2, 0, 0)
         End Try
         Send(w.ToArray())
     End Sub

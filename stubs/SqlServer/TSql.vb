@@ -6,12 +6,13 @@ Imports System.Text.RegularExpressions
 Public Module TSql
 
     Private Const Mark As Char = ChrW(1)
+    Private Const Literal As String = "'(?:[^']|'')*'"
     Private ReadOnly Styles As New Dictionary(Of String, String) From {
         {"106", "DD Mon YYYY"}, {"108", "HH24:MI:SS"}, {"111", "YYYY/MM/DD"}, {"112", "YYYYMMDD"}}
 
     Public Function Rewrite(sql As String) As String
         Dim literals As New List(Of String)
-        Dim s As String = Regex.Replace(sql, "'(?:[^']|'')*'", Function(m)
+        Dim s As String = Regex.Replace(sql, Literal, Function(m)
                                                                   literals.Add(m.Value)
                                                                   Return Mark & (literals.Count - 1) & Mark
                                                               End Function)
@@ -86,9 +87,9 @@ Public Module TSql
     ' (CLAVE, fechaReg).
     Public Function Identifiers(sql As String) As Dictionary(Of String, String)
         Dim names As New Dictionary(Of String, String)
-        Dim code As String = Regex.Replace(sql, "'(?:[^']|'')*'", "")
-        For Each m As Match In Regex.Matches(code, "\bas\s+([A-Za-z_]\w*)|([A-Za-z_]\w*)", RegexOptions.IgnoreCase)
-            If m.Groups(1).Success Then names(m.Groups(1).Value.ToLowerInvariant()) = m.Groups(1).Value
+        Dim code As String = Regex.Replace(sql, Literal, "")
+        For Each m As Match In Regex.Matches(code, "\bas\s+([A-Za-z_]\w*)", RegexOptions.IgnoreCase)
+            names(m.Groups(1).Value.ToLowerInvariant()) = m.Groups(1).Value
         Next
         For Each m As Match In Regex.Matches(code, "[A-Za-z_]\w*")
             If Not names.ContainsKey(m.Value.ToLowerInvariant()) Then names.Add(m.Value.ToLowerInvariant(), m.Value)
