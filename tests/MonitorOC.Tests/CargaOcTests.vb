@@ -1,5 +1,4 @@
 Imports System.IO
-Imports System.Reflection
 
 Public Class CargaOcTests
 
@@ -69,7 +68,7 @@ Public Class CargaOcTests
         Directory.CreateDirectory(sDir)
         File.WriteAllLines(Path.Combine(sDir, "x.INF"), lines)
         frm.ProcessINFFiles(code, sDir, New DirectoryInfo(sDir).GetFiles("*.INF"))
-        Dim dtArchivos As DataTable = GetType(Global.MonitorOC.MonitorOC).GetField("dtArchivos", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(frm)
+        Dim dtArchivos As DataTable = Field(frm, "dtArchivos")
         Return dtArchivos.Rows.Cast(Of DataRow).Select(Function(r) CStr(r(1)) & "|" & CDate(r(2)).ToString("dd/MM/yyyy")).ToArray()
     End Function
 

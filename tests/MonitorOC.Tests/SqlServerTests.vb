@@ -9,13 +9,13 @@ Public Class SqlServerTests
            "WAL", "Walmart", "\WAL", "CHD", "Chedraui", "\CHD")
         Using frm = NewWindow()
             frm.InitForm()
-            Dim dtTiendas As DataTable = GetType(Global.MonitorOC.MonitorOC).GetField("dtTiendas", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(frm)
+            Dim dtTiendas As DataTable = Field(frm, "dtTiendas")
             Assert.Equal({"CLAVE", "TIENDA", "ULT_EJECUCION", "INF", "RUTA"}, dtTiendas.Columns.Cast(Of DataColumn).Select(Function(c) c.ColumnName))
             Assert.Equal({"CHD", "WAL"}, dtTiendas.Rows.Cast(Of DataRow).Select(Function(r) r("CLAVE").ToString()))
             Assert.Equal("\WAL", dtTiendas.Rows(1)("RUTA"))
             Assert.Equal(GetType(Integer), dtTiendas.Columns("INF").DataType)
 
-            Dim dtArchivos As DataTable = GetType(Global.MonitorOC.MonitorOC).GetField("dtArchivos", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(frm)
+            Dim dtArchivos As DataTable = Field(frm, "dtArchivos")
             Assert.Equal(0, dtArchivos.Rows.Count)
             Assert.Equal(GetType(Date), dtArchivos.Columns("FechaOC").DataType)
             Dim dtGrid As DataTable = frm.MtrGrid3.DataSource

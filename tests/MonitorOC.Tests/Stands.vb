@@ -19,6 +19,11 @@ Public Module Stands
         Return frm
     End Function
 
+    ' A private field of the object, such as the window's dtArchivos or tgtDatabase.
+    Public Function Field(obj As Object, name As String) As Object
+        Return obj.GetType().GetField(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(obj)
+    End Function
+
     ' Runs one statement with @p0, @p1... bound to the values.
     Public Function Pg(sql As String, ParamArray values As Object()) As DataTable
         Using cn As New NpgsqlConnection(PgConn)
@@ -94,7 +99,7 @@ Public Module Dialogs
         Dim tmr As New Timer With {.Interval = 100}
         AddHandler tmr.Tick, Sub()
                                  For Each f In Application.OpenForms.Cast(Of Form).Where(Function(x) x.GetType().Name = "MessageBoxForm").ToList()
-                                     shown.Add(f.Text & ": " & f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f))
+                                     shown.Add(f.Text & ": " & Field(f, "msgbox_text"))
                                      f.Close()
                                  Next
                              End Sub

@@ -1,5 +1,3 @@
-Imports System.Reflection
-
 Public Class WindowTests
 
     <Fact>
@@ -22,10 +20,9 @@ Public Class WindowTests
                 Assert.All(jobsOther, Sub(b) Assert.Equal(idx = 0, b.Enabled))
             Next
 
-            Dim fiTarget = GetType(Global.MonitorOC.MonitorOC).GetField("tgtDatabase", BindingFlags.NonPublic Or BindingFlags.Instance)
-            Assert.Equal("LANDADOR", fiTarget.GetValue(frm))
+            Assert.Equal("LANDADOR", Field(frm, "tgtDatabase"))
             frm.MCBxDatabase.SelectedIndex = 1
-            Assert.Equal("PRUMAR", fiTarget.GetValue(frm))
+            Assert.Equal("PRUMAR", Field(frm, "tgtDatabase"))
         End Using
     End Sub
 
