@@ -43,6 +43,7 @@ Partial Public Class MonitorOC
                 Dim diFiles As New System.IO.DirectoryInfo(strFilesPath)
                 Dim aryFiles As System.IO.FileInfo() = diFiles.GetFiles
                 intINFFiles = 0
+                strLastInProcess = ""
                 For Each fsFiles As System.IO.FileInfo In aryFiles
                     OnLoading(True)
                     Select Case UCase(fsFiles.Extension)
@@ -264,7 +265,7 @@ Partial Public Class MonitorOC
                     sTablaINS = "txt_walmart"
                     sSpInsTxt = "exec TXT_WALMART1"
                     sSpInsOV = "exec SP_INSERT_OV_WALMART 0 "
-                Case "CTF"
+                Case "CTF", "COM"
                     sTabla = "txt_orden_comp_cf"
                     sTablaINS = "txt_cityfresco"
                     sSpInsTxt = "exec TXT_CITYFRESCO1"
@@ -447,6 +448,8 @@ Partial Public Class MonitorOC
             End If
         Catch ex As Exception
             Throw
+        Finally
+            If oReader IsNot Nothing Then oReader.Dispose()
         End Try
     End Sub
 
@@ -464,6 +467,7 @@ Partial Public Class MonitorOC
         Dim lTotalRows As Integer
         Dim sbdtResguardos As New System.Data.DataTable
         Dim sbdtCount As New DataTable
+        Dim oConn As OleDbConnection = Nothing
 
         Try
             strSQLCmd = "delete bitacora where tipo = 'RFSH' and nombre = 'FACTURAS_PROV' and segmento = 'RESGUARDOS' " +
@@ -492,7 +496,7 @@ Partial Public Class MonitorOC
                 File.Copy(srcFileINF.FullName, srcFileINF.DirectoryName + "\" + Replace(strFileAttr, "#", "."), True)
 
                 Dim strConnectionString As String = "Provider=Microsoft.Jet.OLEDB.4.0;Extended Properties=Text;Data Source=" + strResguardoDir
-                Dim oConn As New OleDbConnection(strConnectionString)
+                oConn = New OleDbConnection(strConnectionString)
                 oConn.Open()
                 strSQLCmd = "Select COUNT(*) As Expr1 FROM [" + strFileAttr + "]"
                 Dim cmdCount As New OleDbCommand(strSQLCmd, oConn)
@@ -535,6 +539,8 @@ Partial Public Class MonitorOC
             MLblLast.Text = "Ult. Ejec. = " + Format(Now(), "HH:mm")
         Catch ex As Exception
             Throw
+        Finally
+            If oConn IsNot Nothing Then oConn.Dispose()
         End Try
     End Sub
 

@@ -178,7 +178,7 @@ Partial Public Class MonitorOC
             Return li_cnt
 
         Catch ex As Exception
-            Return 0
+            Throw
         End Try
     End Function
 

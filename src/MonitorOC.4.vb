@@ -146,6 +146,8 @@ Partial Public Class MonitorOC
             Throw
         Catch ex As Exception
             Throw
+        Finally
+            SQLConnection1.Dispose()
         End Try
 
 
@@ -183,6 +185,8 @@ Partial Public Class MonitorOC
             Throw
         Catch ex As Exception
             Throw
+        Finally
+            SQLConnection1.Dispose()
         End Try
 
         Return strResult
@@ -217,6 +221,8 @@ Partial Public Class MonitorOC
             Throw
         Catch ex As Exception
             Throw
+        Finally
+            SQLConnection1.Dispose()
         End Try
 
         Return intResult
@@ -374,7 +380,7 @@ Partial Public Class MonitorOC
         For Each filas In adtTable.Rows
             Dim campos As Object
             For Each campos In filas.ItemArray
-                sbData.Append(CStr(campos) & ",")
+                sbData.Append(If(IsDBNull(campos), "", CStr(campos)) & ",")
             Next campos
             'Quitar la última coma y añadir un salto de línea
             sbData.Replace(",", System.Environment.NewLine, sbData.Length - 1, 1)
@@ -550,6 +556,7 @@ Partial Public Class MonitorOC
             End If
 
         Catch ex As Exception
+            OnLoading(False)
             MessageBox.Show(ex.Message, "Reportes ANA:")
         End Try
 
@@ -578,7 +585,7 @@ Partial Public Class MonitorOC
 
         Dim DlgArchivo As OpenFileDialog = New OpenFileDialog()
 
-        DlgArchivo.InitialDirectory = Environment.SpecialFolder.MyComputer
+        DlgArchivo.InitialDirectory = Environment.GetFolderPath(Environment.SpecialFolder.MyComputer)
         DlgArchivo.Title = strTitle
         DlgArchivo.Filter = "Excel files (*.xlsx)|*.xlsx|All files (*.*)|*.*"
         If DlgArchivo.ShowDialog() = DialogResult.OK Then
@@ -641,6 +648,7 @@ Partial Public Class MonitorOC
             OnLoading(False)
 
         Catch ex As Exception
+            OnLoading(False)
             MessageBox.Show(ex.Message, "Desglose de Pagos WM:")
         End Try
 

@@ -27,6 +27,7 @@ Partial Public Class MonitorOC
     Dim strConn, strCmd, strCmdIns, strItem, strVal, strLb, strStrU As String, intResult, intCount, intStart, intLb, intLu, intItem As Integer
     Dim strSep As String = "&"
     Dim arrCheques() As String = {}
+    Dim objReader As StreamReader = Nothing
 
     Try
       OnLoading(True)
@@ -62,7 +63,7 @@ Partial Public Class MonitorOC
       intLu = File.ReadAllLines(strConn).Length
 
       Dim objFile As New FileStream(strConn, FileMode.Open, FileAccess.Read)
-      Dim objReader As New StreamReader(objFile)
+      objReader = New StreamReader(objFile)
 
       strLb = objReader.ReadLine
 
@@ -80,10 +81,10 @@ Partial Public Class MonitorOC
           intStart = InStr(strItem, strSep)
           While intStart > 0
             strVal = Mid(strItem, 1, intStart - 1)
-            ' The first field is the voucher number. It is queued unless an earlier queued number,
-            ' joined with "|", already contains its text.
+            ' The first field is the voucher number. It is queued unless the same number is already
+            ' among the queued ones, joined with "|".
             If intCount = 0 Then
-              If InStr(strStrU, strVal) < 1 Then
+              If InStr("|" & strStrU, "|" & strVal & "|") < 1 Then
                 strStrU = strStrU & strVal & "|"
                 Array.Resize(arrCheques, arrCheques.Length + 1)
                 arrCheques(arrCheques.Length - 1) = strVal
@@ -171,6 +172,8 @@ Partial Public Class MonitorOC
       ProcessINFPagos = If(intResult = 0, 0, 1)  '  Se regresa OK
     Catch aEx As Exception
       Throw
+    Finally
+      If objReader IsNot Nothing Then objReader.Dispose()
     End Try
 
 

@@ -154,6 +154,9 @@ Partial Public Class MonitorOC
         Catch ex As Exception
             ' A bare Throw keeps the original stack trace.
             Throw
+        Finally
+            Mailsmtp.Dispose()
+            If MailMsg IsNot Nothing Then MailMsg.Dispose()
         End Try
 
     End Function

@@ -91,7 +91,7 @@ Partial Public Class MonitorOC
     Sub SelectFolder(ByRef mtrTextObj As MetroFramework.Controls.MetroTextBox, strTitle As String)
         Dim PickFolder As New FolderBrowserDialog
         PickFolder.ShowNewFolderButton = False
-        PickFolder.SelectedPath = IIf(FolderPathBox.Text = "", Environment.SpecialFolder.MyComputer, FolderPathBox.Text)
+        PickFolder.SelectedPath = IIf(FolderPathBox.Text = "", Environment.GetFolderPath(Environment.SpecialFolder.MyComputer), FolderPathBox.Text)
         PickFolder.Description = strTitle
         If PickFolder.ShowDialog() = DialogResult.OK Then
             mtrTextObj.Text = PickFolder.SelectedPath
@@ -224,7 +224,7 @@ Partial Public Class MonitorOC
                     End If
 
                     ' *** Reactivado 2023-02 para recuperar el IMCP al pagar las facturas
-                    If InStr(MTxtSchedFPP.Text, Hora_Ejec) > 0 And MBtnResgProv.Enabled Then
+                    If InStr(MTxtSchedFPP.Text, Hora_Ejec) > 0 And MBtnFactProvPag.Enabled Then
                         t_Monitoring.Stop()
                         actionName = "FactProv_Pag"
                         FacturasProv_Pag(Hora_Ejec)
@@ -284,9 +284,10 @@ Partial Public Class MonitorOC
             End Select
 
         Catch ex As Exception
-            ' An exception skips the Start that follows the job, so the timer stays stopped until
-            ' the switch is turned off and on again; actionName names the last job reached.
+            ' An exception skips the Start that follows the job, so the timer is started again here
+            ' while the switch is on; actionName names the last job reached.
             MessageBox.Show(ex.Message & " (" & Hora_Ejec & ")", "Monitoring.Tick() - " & actionName)
+            If MTggMonitor.Checked Then t_Monitoring.Start()
         End Try
 
     End Sub

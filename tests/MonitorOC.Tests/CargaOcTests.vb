@@ -99,6 +99,9 @@ Public Class CargaOcTests
             Assert.Equal({"45000000022|14/12/2026"}, Process(frm, "CTF", "45000000021&261214&261201&261224&CS&", "45000000021&7501000000011&1&1&1",
                                                            "45000000022&261214&261201&261224&", "45000000022&7501000000028&1&1&1"))
             Assert.Equal({"45000000021|7501000000011|20261214", "45000000022|7501000000028|20261214"}, Loaded("txt_cityfresco"))
+            ' Comercial Mexicana: City Fresco's layout and tables.
+            Assert.Equal({"45000000031|15/12/2026"}, Process(frm, "COM", "45000000031&261215&261201&261225&", "45000000031&7501000000011&1&1&1"))
+            Assert.Contains("45000000031|7501000000011|20261215", Loaded("txt_cityfresco"))
         End Using
     End Sub
 

@@ -75,8 +75,9 @@ Public Class FtpJobTests
             Assert.Equal({"A,B"}, File.ReadAllLines(sFile))
             dt.Rows.Add("x y", 1.5D)
             dt.Rows.Add("""q""", 2D)
+            dt.Rows.Add(DBNull.Value, 3D)
             frm.WriteDatatableToCSVFile(sFile, dt)
-            Assert.Equal({"A,B", "x y,1.5", """q"",2"}, File.ReadAllLines(sFile))
+            Assert.Equal({"A,B", "x y,1.5", """q"",2", ",3"}, File.ReadAllLines(sFile))
         End Using
     End Sub
 

@@ -48,6 +48,14 @@ Public Class ResgProvTests
             Dim log = Pg("select columna, valor, valor_ant from datamart.bitacora")
             Assert.Equal({"MANUAL", "New rows: 0", "Last Date: 2026-01-05"}, log.Rows(0).ItemArray)
             Assert.Equal(0, Pg("select * from landador.prov_fact_resg").Rows.Count)
+
+            ' An amount that can't be read stops the run with its error: the rows before it stay,
+            ' and the run is not logged.
+            File.WriteAllLines(FtpSupplier & "inf_proveedores-2026-01-06.csv", {"1,AAA010101AAA,F-1,10", "2,BBB020202BBB,F-2,N/A"})
+            frm.DTPReprocesaFP.Value = New Date(2026, 1, 6)
+            Assert.Throws(Of FormatException)(Sub() frm.MBtnResgProv.PerformClick())
+            Assert.Equal(1, Pg("select * from landador.prov_fact_resg").Rows.Count)
+            Assert.Equal(1, Pg("select * from datamart.bitacora").Rows.Count)
         End Using
     End Sub
 
