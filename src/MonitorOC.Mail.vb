@@ -2,7 +2,6 @@ Imports System.Net
 Imports System.Net.Mail
 Imports MetroFramework
 Imports System.Data.OleDb
-Imports Microsoft.Office.Interop
 
 Partial Public Class MonitorOC
     Inherits MetroFramework.Forms.MetroForm

@@ -9,7 +9,6 @@ Partial Public Class MonitorOC
 
     Public Sub TabularMetroGrid(ByRef mtrGrid As MetroGrid, ByVal str_SQL As String, ByRef hdrColor As Color,
                                 Optional asDatabase As String = Nothing, Optional asDataServer As String = Nothing, Optional aiPKeyArray As Integer() = Nothing)
-        Dim i As Integer
         Dim lineColor As Color = Color.FromArgb(210, 210, 215)
         Dim selectBackColor As Color = Color.FromArgb(208, 218, 238)
         Dim selectForeColor As Color = Color.MidnightBlue
@@ -62,12 +61,10 @@ Partial Public Class MonitorOC
         ' Ya ajustado el grid sin sus columnas
         ' ahora si ajustar el despliegue
         ' de mtrGrid.Columns y ponerlo en orden a mostrar.
-        i = 0
         ' The grid is reused across loads and AllowUserToOrderColumns is on, so column order is
         ' reset to the query's ordinal order, undoing any drag made by the user.
         For iLoop As Integer = 0 To mtrGrid.Columns.Count - 1
-            mtrGrid.Columns(iLoop).DisplayIndex = i
-            i = i + 1
+            mtrGrid.Columns(iLoop).DisplayIndex = iLoop
         Next
     End Sub
 
@@ -238,7 +235,6 @@ Partial Public Class MonitorOC
         Dim strSQLStatement As String
         Dim strFilename As String
         Dim strDestFile As String
-        Dim strCSVFile As String
         Dim sAuditDate As String
         Dim cDescFtp As New DescargaFTP
 
@@ -312,7 +308,6 @@ Partial Public Class MonitorOC
         Dim strSQLStatement As String
         Dim sFile As String
         Dim sRDest As String
-        Dim strCSVFile As String
         Dim cDescFtp As New DescargaFTP
         Dim sPath As String = Application.StartupPath & "\InfResguardos"
         Dim sRSrc As String = "\\192.168.1.104\F\Beldavan 2020\InfResguardos"
@@ -414,8 +409,6 @@ Partial Public Class MonitorOC
         Dim sSQL As String
         Dim sPedimento As String
         Dim sFechaEnt As String
-        Dim sTCambio As String
-        Dim sTCOrigen As String
         Dim intIndex As Integer
         Dim intDetalle As Integer
 
@@ -603,7 +596,6 @@ Partial Public Class MonitorOC
         ' backslash.
         Dim sPath As String = OcPathCombo.Text & PaymentBreakdownBox.Text
         Dim sFile As String
-        Dim sMoveFile As String
         Dim directorio As New IO.DirectoryInfo(sPath)
         Dim archivos() As FileInfo = directorio.GetFiles("*.INF")
 
@@ -643,7 +635,7 @@ Partial Public Class MonitorOC
             MtrGrid3.AutoResizeColumns()
 
             ' SMTPEmailSend is called even when no .INF file was found, with a count of 0.
-            Dim main = SMTPEmailSend("DESGLOSE", intRows, Nothing, Nothing)
+            Dim tskDesglose As Task(Of Boolean) = SMTPEmailSend("DESGLOSE", intRows, Nothing, Nothing)
 
             OnLoading(False)
 

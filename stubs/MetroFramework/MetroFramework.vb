@@ -207,7 +207,7 @@ Namespace MetroFramework.Controls
 
     Public Class MetroProgressBar
         Inherits ProgressBar
-        Public Property Style As MetroColorStyle
+        Public Shadows Property Style As MetroColorStyle
     End Class
 
     Public Class MetroGrid
