@@ -213,7 +213,7 @@ Partial Public Class MonitorOC
     Public Sub ProcessINFFiles(asCode As String, asFilesPath As String, arrFiles As FileInfo())
         Dim bdWriteFile As Boolean
         Dim sSQLCmd, sLine, sField, sData, sTabla, sTablaINS, sSpInsTxt, sSpInsOV, strFileBkpDir, sName As String
-        Dim lInit1, lEnd1, lLoop, lLines, lIdxOC, lOVTotal, lTxtFoundLn, lNextDel As Integer
+        Dim lInit1, lEnd1, lLoop, lFiles, lIdxOC, lOVTotal, lTxtFoundLn, lNextDel As Integer
         Dim oReader As System.IO.StreamReader = Nothing
         Dim oFile As FileStream
         Dim sFileName As String
@@ -308,7 +308,7 @@ Partial Public Class MonitorOC
 
                 ' Fill INF files: num_oc, importes, items, archivos txt bandera
                 lLoop = 1
-                lLines = arrFiles.Length
+                lFiles = arrFiles.Length
                 For Each oArchINF As System.IO.FileInfo In arrFiles
                     lOVTotal = 0
                     sNumOC = ""
@@ -436,7 +436,7 @@ Partial Public Class MonitorOC
                     ' is processed twice within one minute.
                     File.Move(oArchINF.FullName, strFileBkpDir + "\" + Replace(sFileName, ".INF", ".txt"))
 
-                    MtrProgBar.Value = (lLoop / lLines) * 100
+                    MtrProgBar.Value = (lLoop / lFiles) * 100
                     lLoop += 1
                 Next ' Archivo INF
 

@@ -24,7 +24,7 @@ Partial Public Class MonitorOC
   Public Function ProcessINFPagos(infFile As System.IO.FileInfo, strDatabase As String, strfchReg As String) As Integer
 
 
-    Dim strConn, strCmd, strCmdIns, strItem, strVal, strLb, strStrU As String, intResult, intCount, intStart, intLb, intLu, intItem As Integer
+    Dim strFile, strCmd, strCmdIns, strItem, strVal, strLb, strStrU As String, intResult, intCount, intStart, intLb, intLu, intItem As Integer
     Dim strSep As String = "&"
     Dim arrCheques() As String = {}
     Dim objReader As StreamReader = Nothing
@@ -59,10 +59,10 @@ Partial Public Class MonitorOC
       Dim MitbDat As DataTable = MtrGrid3.DataSource
       MitbDat.Rows.Clear()
 
-      strConn = infFile.FullName
-      intLu = File.ReadAllLines(strConn).Length
+      strFile = infFile.FullName
+      intLu = File.ReadAllLines(strFile).Length
 
-      Dim objFile As New FileStream(strConn, FileMode.Open, FileAccess.Read)
+      Dim objFile As New FileStream(strFile, FileMode.Open, FileAccess.Read)
       objReader = New StreamReader(objFile)
 
       strLb = objReader.ReadLine

@@ -70,7 +70,7 @@ Partial Public Class MonitorOC
 
     ' This method populates the mtrGrid DATAGRIDVIEW with data
     ' returned by the execution of the string str_SQL query
-    ' on the database asConnString
+    ' on the database strDatabase
     Public Function DataTableGrid(ByRef mtrGrid As MetroGrid, ByVal strSQL As String, Optional ByVal strDatabase As String = Nothing,
                                   Optional ByVal aintPrimaryKey() As Integer = Nothing) As DataTable
 
@@ -152,8 +152,7 @@ Partial Public Class MonitorOC
 
     Public Function GetDataSQL(ByVal strSQL As String, Optional ByVal strDatabase As String = Nothing) As String
         Dim strResult As String = ""
-        Dim dsDataSet As New DataTable
-        Dim intRow As Int32
+        Dim dtTable As New DataTable
         Dim strDbConnection As String
 
         strDbConnection = GetConnectionString(strDatabase)
@@ -169,13 +168,13 @@ Partial Public Class MonitorOC
             myCommand.CommandTimeout = 0
 
             Dim myDataAdapter As New SqlDataAdapter(myCommand)
-            intRow = myDataAdapter.Fill(dsDataSet)
+            myDataAdapter.Fill(dtTable)
             SQLConnection1.Close()
 
-            For Each drRowView As DataRow In dsDataSet.Rows
+            For Each drRow As DataRow In dtTable.Rows
                 ' Each row overwrites the previous one, so the result is the first column of the
                 ' last row, or "" when the query returns no rows.
-                strResult = drRowView.Item(0).ToString()
+                strResult = drRow.Item(0).ToString()
             Next
 
         Catch cnxErr As SqlException
@@ -608,7 +607,6 @@ Partial Public Class MonitorOC
             Dim sSQL As String = "select replace(convert(char(10), getdate(), 111), '/', '-') + ' ' + convert(char(5), getdate(), 108) as fechaReg"
             Dim sFechaReg As String = GetDataSQL(sSQL)
             Dim intRows As Integer = 0
-            Dim sCadena As String = ""
 
             For Each aviso In archivos
                 ' The counts returned per file are summed into the figure sent with the notice.

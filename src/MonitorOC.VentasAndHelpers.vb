@@ -193,7 +193,7 @@ Partial Public Class MonitorOC
     Public Function RetrieveMailAccounts(ObjName As String, li_Tot As Integer, Optional strNombre As String = Nothing, Optional strClave As String = Nothing) As ArrayList
         Dim arrList As New ArrayList
         Dim qryStr, strReq As String
-        Dim rsFinger As DataTable
+        Dim rsAccounts As DataTable
 
         Select Case ObjName
             Case "MONITOR_OC", "MONITOR_PEDIMENTOS", "MONITOR_DESGLOSE"
@@ -225,9 +225,9 @@ Partial Public Class MonitorOC
                      ") d order by req"
         End If
 
-        rsFinger = DataTableSQL(qryStr, Nothing)
+        rsAccounts = DataTableSQL(qryStr, Nothing)
 
-        For Each dtRow As DataRow In rsFinger.Rows
+        For Each dtRow As DataRow In rsAccounts.Rows
             arrList.Add(dtRow(0).ToString())
         Next
 
